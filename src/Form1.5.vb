@@ -40,7 +40,7 @@ Partial Public Class Form1
         Dim pom_Blad As Boolean = False
         Select Case ComboBox_Rejestr.Text
 
-            Case "Pekao SA (MT940)"
+            Case "Pekao SA (PROFFICE MT940)"
                 pom_Blad = Wczytaj_PLIK_PROFFICE_MT940(Me, "Plik Pekao SA MT940 txt|*.txt|Wszystkie pliki|*.*", "*.txt")
 
             Case "mBank (MT940)"

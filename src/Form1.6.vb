@@ -33,7 +33,7 @@ Partial Public Class Form1
 
 
 
-        liczba = Oddaj_Wyciagi_per_Nazwa_Bazy_CDN(pom_Baza).Lenght
+        liczba = Dokumenty_MT940_Wyciagi.Oddaj_Wyciagi_per_Nazwa_Bazy_CDN(pom_Baza).Lenght
 
         If liczba > 0 Then
             Form_Status_Dodaj_Opis(IIf(_Czy_Wersja_Demo, "#C", "") & "Liczba wyciągów do przeniesienia: " & liczba & _
@@ -52,8 +52,8 @@ Partial Public Class Form1
 
             Dim temp_liczba As Integer
             Dim wyciagi_temp As New List(Of JK_MT940_Wyciagi_Class.JK_MT940_Wyciag)
-            For temp_liczba = 0 To Oddaj_Wyciagi_per_Nazwa_Bazy_CDN(pom_Baza).Wyciagi.Length - 1
-                wyciagi_temp.Add(Oddaj_Wyciagi_per_Nazwa_Bazy_CDN(pom_Baza).Wyciagi(temp_liczba))
+            For temp_liczba = 0 To Dokumenty_MT940_Wyciagi.Oddaj_Wyciagi_per_Nazwa_Bazy_CDN(pom_Baza).Wyciagi.Length - 1
+                wyciagi_temp.Add(Dokumenty_MT940_Wyciagi.Oddaj_Wyciagi_per_Nazwa_Bazy_CDN(pom_Baza).Wyciagi(temp_liczba))
             Next
 
             ' Sorting by statement date saves earlier statements before later ones.

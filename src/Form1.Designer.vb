@@ -103,7 +103,7 @@ Partial Class Form1
         Me.ComboBox_Rejestr.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBox_Rejestr.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.ComboBox_Rejestr.FormattingEnabled = True
-        Me.ComboBox_Rejestr.Items.AddRange(New Object() {"Pekao SA (PROFFICE MT940)", "mBank (MT940)", "ING (MT940)", "iPKO (MT940)"})
+        Me.ComboBox_Rejestr.Items.AddRange(New Object() {"Pekao SA (PROFFICE MT940)", "mBank (MT940)", "mBank (wyciąg z kart)", "ING (MT940)", "iPKO (MT940)"})
         Me.ComboBox_Rejestr.Location = New System.Drawing.Point(101, 86)
         Me.ComboBox_Rejestr.Name = "ComboBox_Rejestr"
         Me.ComboBox_Rejestr.Size = New System.Drawing.Size(303, 21)

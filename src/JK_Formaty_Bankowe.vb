@@ -38,7 +38,8 @@ Public Module JK_Formaty_Bankowe
 
     ''' <summary>
     ''' Reads IBM852-encoded MT940 files into the shared lists, one statement per ":20:" tag.
-    ''' _rozszerzenie serves both as the dialog filter and as the folder search pattern.
+    ''' _maska_plikow is the dialog filter; _rozszerzenie is the preset file name and the folder
+    ''' search pattern.
     ''' </summary>
     Function Wczytaj_PLIK_PROFFICE_MT940(ByVal _Form As Object, ByVal _maska_plikow As String, ByVal _rozszerzenie As String) As Boolean
 
@@ -61,7 +62,7 @@ Public Module JK_Formaty_Bankowe
             '### Windows File
             With _Form.OpenFileDialog1
                 .InitialDirectory = File_Path
-                .Filter = _rozszerzenie
+                .Filter = _maska_plikow
                 .FileName = _rozszerzenie
             End With
 
@@ -1419,7 +1420,7 @@ Wyjscie:
                         Pozycja.Data_Ksiegowania = row("Data operacji")
                         Pozycja.Data_Waluty = row("Data waluty")
                         'Nie analizuje daty sprzedazy - nie da sie podczas importu po niej odrozniac platnosci
-                        Pozycja.Kierunek = IIf(Mid(row("Kwota"), 1, 1) = "-", JK_Bibliotekax_4.Module_JK_MT940.JK_MT940_Wyciagi.JK_MT940_Wyciag.JK_MT940_Pozycja_Wyciagu.Kierunek_Kwoty.Debet, JK_Bibliotekax_4.Module_JK_MT940.JK_MT940_Wyciagi.JK_MT940_Wyciag.JK_MT940_Pozycja_Wyciagu.Kierunek_Kwoty.Kredyt)
+                        Pozycja.Kierunek = IIf(Mid(row("Kwota"), 1, 1) = "-", JK_Bibliotekax_4.JK_Struktury.JK_MT940_Wyciagi_Class.JK_MT940_Pozycja_Element.Kierunek_Kwoty.Debet, JK_Bibliotekax_4.JK_Struktury.JK_MT940_Wyciagi_Class.JK_MT940_Pozycja_Element.Kierunek_Kwoty.Kredyt)
                         Pozycja.Litera_Kodu_Waluty = row("Waluta")
                         ' Dots become commas before CDbl, so "-1234.56" reads as 1234.56 where the
                         ' comma is the decimal separator. Math.Abs drops the sign, which Kierunek
