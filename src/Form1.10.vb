@@ -69,6 +69,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub DGV_Lista_Wyciagow_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DGV_Lista_Wyciagow.CellValueChanged
+        Filtruj_Pozycje()
     End Sub
 
 #Region "Dokumenty do rozliczenia"

@@ -1267,7 +1267,7 @@ Wyjscie:
                         Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Litera_Kodu_Waluty = list(4)
                         ' Kwota keeps the minus sign here, while the CSV reader stores the
                         ' absolute value.
-                        Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Kwota = CDbl(list(3).Replace(",", "."))
+                        Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Kwota = CDbl(list(3))
                         Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Kod_Tranzakcji = list(9)
                         ' Field 5 is copied into all four text fields.
                         Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Referencje_klienta = list(5)
