@@ -10,7 +10,7 @@ export LANG=pl_PL.UTF-8 LC_ALL=pl_PL.UTF-8 MONO_IOMAP=all
 export ERP_STANDIN_CONNECTION="Data Source=127.0.0.1;User ID=sa;Password=demo"
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 set +e
-xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/JKImportWyciagow.Tests/bin/Debug/net48/JKImportWyciagow.Tests.dll -parallel none -noshadow | tee /tmp/jk_testy.log
+xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/JKImportWyciagow.Tests/bin/Debug/net48/JKImportWyciagow.Tests.dll -parallel none -noshadow -noappdomain | tee /tmp/jk_testy.log
 rc=${PIPESTATUS[0]}
 set -e
 # The plain closing line: "N passed, N failed".
