@@ -119,6 +119,8 @@ Public Class JKDGV_Class
     Private _Nadrzedny As JKDGV_Class
     Private _Link As DGV_Podrzedne_Class
     Private _Klucz_Podrzednych As String
+    ' Set by a check or uncheck: the detail grids show what the checks filter until a row is selected.
+    Private _Po_Zaznaczeniu As Boolean
     Private _Wiazanie As Boolean
 
     ''' <summary>
@@ -180,6 +182,7 @@ Public Class JKDGV_Class
             _Wiazanie = False
         End If
         Aktualizuj_EnabledAfterCheck()
+        _Po_Zaznaczeniu = False
         Odswiez_Podrzedne(True)
     End Sub
 
@@ -488,6 +491,7 @@ Public Class JKDGV_Class
     Private Sub _DGV_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles _DGV.CellClick
         If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso _DGV.Columns(e.ColumnIndex).Name = Kolumna_Zaznacz Then
             Dim c = _DGV.Rows(e.RowIndex).Cells(e.ColumnIndex)
+            _Po_Zaznaczeniu = True
             c.Value = Not (TypeOf c.Value Is Boolean AndAlso CBool(c.Value))
         End If
     End Sub
@@ -509,10 +513,10 @@ Public Class JKDGV_Class
 
     ''' <summary>
     ''' The master's key for this detail grid: False (no narrowing) when there is no master, a
-    ''' master row is checked, or no master row is selected.
+    ''' master row is checked or was just unchecked, or no master row is selected.
     ''' </summary>
     Private Function Klucz_Nadrzednego(ByRef _Klucz As String) As Boolean
-        If _Nadrzedny Is Nothing OrElse _Nadrzedny.GetChecked_Dictionary.Count > 0 Then Return False
+        If _Nadrzedny Is Nothing OrElse _Nadrzedny._Po_Zaznaczeniu OrElse _Nadrzedny.GetChecked_Dictionary.Count > 0 Then Return False
         Dim g = _Nadrzedny._DGV
         Dim wiersz = If(g.CurrentRow, If(g.SelectedCells.Count > 0, g.Rows(g.SelectedCells(0).RowIndex), Nothing))
         Dim drv = If(wiersz Is Nothing, Nothing, TryCast(wiersz.DataBoundItem, DataRowView))
@@ -531,7 +535,9 @@ Public Class JKDGV_Class
     End Sub
 
     Private Sub _DGV_SelectionChanged(sender As Object, e As EventArgs) Handles _DGV.SelectionChanged
-        If GetChecked_Dictionary.Count = 0 Then Odswiez_Podrzedne(False)
+        If GetChecked_Dictionary.Count > 0 Then Exit Sub
+        _Po_Zaznaczeniu = False
+        Odswiez_Podrzedne(False)
     End Sub
 
 #End Region

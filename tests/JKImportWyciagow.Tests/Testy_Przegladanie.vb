@@ -32,9 +32,12 @@ Public Class Testy_Przegladanie
         P.Kliknij_Komorke(P.Okno.DGV_Lista_Wyciagow, "JKDGV_Zaznacz", 1)
         Assert.Equal(6, Kwoty_Pozycji.Length)
 
+        ' Unchecking them all shows every item again, until a statement is selected.
         P.Kliknij_Komorke(P.Okno.DGV_Lista_Wyciagow, "JKDGV_Zaznacz", 0)
         P.Kliknij_Komorke(P.Okno.DGV_Lista_Wyciagow, "JKDGV_Zaznacz", 1)
-        Assert.Equal({100, 199.99, 2460}, Kwoty_Pozycji)
+        Assert.Equal(6, Kwoty_Pozycji.Length)
+        P.Wybierz(P.Okno.DGV_Lista_Wyciagow, "Numer_Wyciągu", "00001/2026")
+        Assert.Equal({50, 123, 861}, Kwoty_Pozycji)
     End Sub
 
     <Fact>
