@@ -153,6 +153,8 @@ Public Class JKDGV_Class
         End Select
         _DGV.AutoGenerateColumns = False
         _DGV.ReadOnly = True
+        ' Rows lower than the font's line and its margins show no text (seen under Mono).
+        _DGV.RowTemplate.Height = Math.Max(_DGV.RowTemplate.Height, _DGV.Font.Height + 5)
         Odswiez_DGV(True, _DataSource)
     End Sub
 

@@ -28,4 +28,4 @@ ustaw Haslo_Operatora ""
 export LANG=pl_PL.UTF-8 LC_ALL=pl_PL.UTF-8 MONO_IOMAP=all
 export ERP_STANDIN_CONNECTION="${ERP_STANDIN_CONNECTION:-Data Source=127.0.0.1;User ID=sa;Password=demo}"
 program=src/bin/Debug/net48/JK_Import_Wyciagow.exe
-if [ -n "${DISPLAY:-}" ]; then exec mono "$program"; else exec xvfb-run -a -s "-screen 0 1280x1024x24" mono "$program"; fi
+if [ -n "${DISPLAY:-}" ]; then exec mono "$program"; else exec xvfb-run -a -s "-screen 0 1600x1200x24" mono "$program"; fi
