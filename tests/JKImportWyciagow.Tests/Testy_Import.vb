@@ -22,7 +22,9 @@ Public Class Testy_Import
 
         Dim Linie = P.Na_UI(Function() Module_Form_Status.Form_Status_Formatka.ListView_Opis.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray)
         Assert.Contains(Linie, Function(l) l.EndsWith("wersja DEMO przenosi 1 wyciąg oraz max 10 pozycji."))
+        ' An item without an account, and one whose account nobody has, are booked to customer 1.
         Assert.Contains(Linie, Function(l) l.StartsWith("Brak podmiotu z rachunkiem: puste pole nr rachunku") AndAlso l.EndsWith("!NIEOKREŚLONY!"))
+        Assert.Contains("Brak podmiotu z rachunkiem: 11114020040000888877776666 zostanie użyty kontrahent !NIEOKREŚLONY!", Linie)
         Assert.Contains("Liczba rozliczeń do przeniesienia: 2", Linie)
         Assert.Equal("Koniec importu.", Linie.Last)
         Assert.DoesNotContain(Linie, Function(l) l.StartsWith("Błąd"))
@@ -31,8 +33,8 @@ Public Class Testy_Import
         Dim Raport = Program_Fixture.Sql("SELECT BRp_BRpID, BRp_NumerObcy, BRp_DataOtw, BRp_DataZam FROM CDN.BnkRaporty").Rows.Cast(Of DataRow).Single
         Assert.Equal({"00011", "2026-12-01", "2026-12-01"}, {Raport(1), Format(Raport(2), "yyyy-MM-dd"), Format(Raport(3), "yyyy-MM-dd")})
         Dim Zapisy = Program_Fixture.Sql("SELECT z.BZp_Kwota, z.BZp_Kierunek, d.DDf_Symbol, z.BZp_PodmiotTyp, z.BZp_PodmiotID, z.BZp_ImportRowId FROM CDN.BnkZapisy z INNER JOIN CDN.DokDefinicje d ON d.DDf_DDfID = z.BZp_DDfID WHERE z.BZp_BRpID = " & Raport(0) & " ORDER BY z.BZp_BZpID").Rows.Cast(Of DataRow).ToArray
-        Assert.Equal({"500 1 BP 1 3", "350 -1 BW 3 1", "45,9 -1 BW 1 1"}, Zapisy.Select(Function(r) CDbl(r(0)) & " " & r(1) & " " & r(2) & " " & r(3) & " " & r(4)))
-        Assert.Equal(Pozycje.Take(3).Select(Function(x) x.Guid.ToString), Zapisy.Select(Function(r) r(5).ToString))
+        Assert.Equal({"500 1 BP 1 3", "350 -1 BW 3 1", "45,9 -1 BW 1 1", "75 -1 BW 1 1"}, Zapisy.Select(Function(r) CStr(CDbl(r(0)) & " " & r(1) & " " & r(2) & " " & r(3) & " " & r(4))))
+        Assert.Equal(Pozycje.Take(4).Select(Function(x) x.Guid.ToString), Zapisy.Select(Function(r) r(5).ToString))
 
         ' The planned documents are settled with the new records and leave the documents to settle.
         Assert.Equal(2, Program_Fixture.Sql("SELECT * FROM dbo.JK_Import_Wyciagow w INNER JOIN CDN.BnkZapisy z ON z.BZp_BZpID = w.JK_Import_Wyciagow_DokIdKb").Rows.Count)

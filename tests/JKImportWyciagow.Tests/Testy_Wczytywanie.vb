@@ -36,12 +36,12 @@ Public Class Testy_Wczytywanie
 
         Assert.Equal({"00011", "00012"}, P.Kolumna(P.Okno.DGV_Lista_Wyciagow, "Numer_Wyciągu"))
         Assert.Equal({"5000,00", "5104,10"}, P.Kolumna(P.Okno.DGV_Lista_Wyciagow, "Saldo_Otwarcia"))
-        Assert.Equal({500, 350, 45.9, 1230, 12}, Pozycje.Select(Function(x) x.Kwota))
+        Assert.Equal({500, 350, 45.9, 75, 1230, 12}, Pozycje.Select(Function(x) x.Kwota))
         Assert.Equal("Płatność FS/2/2026", Pozycje(0).Opis_Tranzakcji)
         Assert.Equal("92114020040000333344445555", Pozycje(0).Rachunek_Klienta)
         Assert.Equal("BETA SPÓŁKA AKCYJNAWARSZAWA", Pozycje(0).Podmiot.Nazwa)
         Assert.Equal("REF1", Pozycje(0).Referencje_klienta)
-        Assert.Equal({"Przychod", "Rozchod", "Rozchod", "Przychod", "Rozchod"}, Pozycje.Select(Function(x) x.Kierunek.ToString))
+        Assert.Equal({"Przychod", "Rozchod", "Rozchod", "Rozchod", "Przychod", "Rozchod"}, Pozycje.Select(Function(x) x.Kierunek.ToString))
         Assert.All(JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi.Wyciagi, Sub(w) Assert.Equal("CDN_DEMO", w.Nazwa_Bazy_CDN))
     End Sub
 
