@@ -17,7 +17,7 @@ Public Module JK_Wczytaj_Pliki
                                      ByVal _Pokaz_Komunikat As Boolean, ByVal _Naglowek As Boolean) As DataTable
         Dim Tabela As New DataTable
         Try
-            Dim Sciezka As String = IO.Path.Combine(_Folder & "", _Plik)
+            Dim Sciezka As String = _Folder & _Plik
             Dim Bajty As Byte() = IO.File.ReadAllBytes(Sciezka)
             Dim Kodowanie As System.Text.Encoding
             If (_Kodowanie & "").Trim <> "" Then

@@ -84,5 +84,9 @@ Public Class Testy_Wczytywanie
         Assert.Single(Komunikaty)
         Assert.Equal({"00003/2026"}, P.Kolumna(P.Okno.DGV_Lista_Wyciagow, "Numer_Wyciągu"))
         Assert.Equal({123, 861, 50}, Pozycje.Where(Function(x) x.Guid_Wyciag = JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi.Wyciagi(0).Guid).Select(Function(x) x.Kwota))
+
+        ' The CSV readers join the folder and the file name that the folder's listing gives.
+        P.Wczytaj("ING (MT940)", IO.Path.Combine(Program_Fixture.Dane, "ing"))
+        Assert.Equal({861, 1250.5, 15}, Pozycje.Select(Function(x) x.Kwota))
     End Sub
 End Class
