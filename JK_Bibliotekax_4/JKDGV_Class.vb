@@ -5,9 +5,10 @@ Imports System.Reflection
 ''' Read-only grid bound to a DataTable (the grid's DataSource is the DataTable itself), built from
 ''' a list of the library's structures (array or List) or from a query (Kwerenda) on Connection_Baza.
 ''' Checked rows: a grid with an EnabledAfterCheck control gets a check box column (JKDGV_Zaznacz,
-''' toggled by a click). Master/detail: while no master row is checked, the detail grid shows only
-''' rows whose Pole_Podrzedne equals Pole_Nadrzedne of the master's selected row; while rows are
-''' checked, only its own DataSource_Where applies (the caller filters by the checked rows).
+''' toggled by a click). Master/detail: the detail grid shows only rows whose Pole_Podrzedne equals
+''' Pole_Nadrzedne of the master's selected row; once a master row is checked or unchecked, only
+''' its own DataSource_Where applies (the caller filters by the checked rows) until a master row is
+''' selected again with none checked.
 ''' </summary>
 Public Class JKDGV_Class
 
