@@ -63,7 +63,7 @@ Partial Public Class Form1
             ' Both outcomes run as one batch: an existing row for this document and entry gets its
             ' flag and icon set, otherwise a new row is inserted.
             sq = " if exists(SELECT JK_Import_Wyciagow_ID FROM dbo.JK_Import_Wyciagow where JK_Import_Wyciagow_DokTyp = " & DokTyp & " and JK_Import_Wyciagow_DokId = " & DokId & " and JK_Import_Wyciagow_Pozycja_Guid = @guid ) " + vbNewLine
-            sq = sq & " update dbo.JK_Import_Wyciagow set JK_Import_Wyciagow_Rozliczaj = 1 , JK_Import_Wyciagow_Obrazek = @photo where JK_Import_Wyciagow_DokTyp = " & DokTyp & " and JK_Import_Wyciagow_DokId = " & DokId & " " + vbNewLine
+            sq = sq & " update dbo.JK_Import_Wyciagow set JK_Import_Wyciagow_Rozliczaj = 1 , JK_Import_Wyciagow_Obrazek = @photo where JK_Import_Wyciagow_DokTyp = " & DokTyp & " and JK_Import_Wyciagow_DokId = " & DokId & " and JK_Import_Wyciagow_Pozycja_Guid = @guid " + vbNewLine
             sq = sq & " else " + vbNewLine
             sq = sq & " insert into dbo.JK_Import_Wyciagow (JK_Import_Wyciagow_Rozliczaj, JK_Import_Wyciagow_Obrazek, JK_Import_Wyciagow_DokTyp, JK_Import_Wyciagow_DokId, JK_Import_Wyciagow_Pozycja_Guid) values (1, @photo, " & DokTyp & ", " & DokId & ", @guid ) " + vbNewLine
 
@@ -112,7 +112,7 @@ Partial Public Class Form1
 
       Dim sq As String
       sq = " if exists(SELECT JK_Import_Wyciagow_ID FROM dbo.JK_Import_Wyciagow where JK_Import_Wyciagow_DokTyp = " & DokTyp & " and JK_Import_Wyciagow_DokId = " & DokId & " and JK_Import_Wyciagow_Pozycja_Guid = @guid ) " + vbNewLine
-      sq = sq & " update dbo.JK_Import_Wyciagow set JK_Import_Wyciagow_Rozliczaj = 1, JK_Import_Wyciagow_Obrazek = @photo where JK_Import_Wyciagow_DokTyp = " & DokTyp & " and JK_Import_Wyciagow_DokId = " & DokId & " " + vbNewLine
+      sq = sq & " update dbo.JK_Import_Wyciagow set JK_Import_Wyciagow_Rozliczaj = 1, JK_Import_Wyciagow_Obrazek = @photo where JK_Import_Wyciagow_DokTyp = " & DokTyp & " and JK_Import_Wyciagow_DokId = " & DokId & " and JK_Import_Wyciagow_Pozycja_Guid = @guid " + vbNewLine
       sq = sq & " else " + vbNewLine
       sq = sq & " insert into dbo.JK_Import_Wyciagow (JK_Import_Wyciagow_Rozliczaj, JK_Import_Wyciagow_Obrazek, JK_Import_Wyciagow_DokTyp, JK_Import_Wyciagow_DokId, JK_Import_Wyciagow_Pozycja_Guid) values (1, @photo, " & DokTyp & ", " & DokId & ", @guid ) " + vbNewLine
       Using Con As New SqlClient.SqlConnection(conStr)
