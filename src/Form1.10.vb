@@ -13,6 +13,7 @@ Partial Public Class Form1
         ' during the work.
         Enabled = False
         Application.DoEvents()
+        Try
         Dim BazaDanych = ComboBox_Bazy_Wielofirmowosc.Text
         ' A combo entry with a ';' holds the database name in its second part.
         If BazaDanych.Split(";").Length > 1 Then
@@ -43,9 +44,11 @@ Partial Public Class Form1
             Next
             JKDGV_Pozycje.Odswiez_DGV(True, JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje, False)
         End Using
+        Finally
         TS_ProgressBar.Visible = False
         Enabled = True
         Application.DoEvents()
+        End Try
     End Sub
 
     Private Sub Filtruj_Pozycje()

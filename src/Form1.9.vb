@@ -27,6 +27,8 @@ Partial Public Class Form1
         Me.Enabled = False
         ' Lets the progress bar and cleared text box repaint before the long loop starts.
         Application.DoEvents()
+        ' Whatever the search meets, the Finally below gives the window back.
+        Try
 
 
         Dim _SerwerBaza As String = ComboBox_Bazy_Wielofirmowosc.Text
@@ -308,13 +310,15 @@ Partial Public Class Form1
         ' visible.
         JKDGV_Pozycje.Odswiez_DGV(False, JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje)
 
-        TS_ProgressBar.Visible = False
-
         TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.Resources.FLAGA_ZIELONA_16x16, "Koniec szukania możliwych rozliczeń.")
 
-        ' Re-enabled only after the whole loop and refresh have finished.
+        Finally
+        TS_ProgressBar.Visible = False
+
+        ' Re-enabled after the whole loop and refresh, or after the error that stopped them.
         Me.Enabled = True
         Application.DoEvents()
+        End Try
     End Sub
 
 #End Region

@@ -38,6 +38,23 @@ Public Class Testy_Rozliczenia
     End Sub
 
     <Fact>
+    Public Sub Szukanie_oddaje_okno_takze_po_bledzie()
+        P.Na_UI(Sub() P.Okno.CheckBox_Automatycznie_szukaj.Checked = False)
+        Try
+            P.Wczytaj("Pekao SA (PROFFICE MT940)", Pekao)
+            ' The server refuses the connection that would plan the settlement found.
+            JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Haslo = "zle"
+            Assert.ThrowsAny(Of Exception)(Sub() P.Kliknij(P.Okno.Button_SzukajRozliczen))
+        Finally
+            JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Haslo = "demo"
+            P.Na_UI(Sub() P.Okno.CheckBox_Automatycznie_szukaj.Checked = True)
+        End Try
+
+        Assert.True(P.Na_UI(Function() P.Okno.Enabled))
+        Assert.False(P.Na_UI(Function() P.Okno.TS_ProgressBar.Visible))
+    End Sub
+
+    <Fact>
     Public Sub Rozliczenie_planuje_sie_i_usuwa_recznie()
         P.Wczytaj("Pekao SA (PROFFICE MT940)", Pekao)
         P.Wybierz(P.Okno.DGV_Lista_Wyciagow, "Numer_Wyciągu", "00002/2026")
