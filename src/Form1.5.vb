@@ -127,9 +127,10 @@ Partial Public Class Form1
 
     Public Sub Rozliczaj_KB(ByVal pom_Baza As String)
 
-        ' Only rows that already have a cash-and-bank entry id are settled. The table is emptied
-        ' on every load, so these rows come from the current load only.
-        Dim Tabela_Dok_KB As DataTable = Tabela_Select("JK_Import_Wyciagow_DokTyp, JK_Import_Wyciagow_DokId, JK_Import_Wyciagow_DokIdKb", "dbo.JK_Import_Wyciagow", "not JK_Import_Wyciagow_DokIdKb is null", "", False, 0)
+        ' Only rows that already have a cash-and-bank entry id are settled; a row whose entry was
+        ' not imported keeps the column's default 0. The table is emptied on every load, so these
+        ' rows come from the current load only.
+        Dim Tabela_Dok_KB As DataTable = Tabela_Select("JK_Import_Wyciagow_DokTyp, JK_Import_Wyciagow_DokId, JK_Import_Wyciagow_DokIdKb", "dbo.JK_Import_Wyciagow", "JK_Import_Wyciagow_DokIdKb <> 0", "", False, 0)
         Dim pom_Ilosc_Poz As Integer = Tabela_Dok_KB.Rows.Count
 
         If pom_Ilosc_Poz > 0 Then
