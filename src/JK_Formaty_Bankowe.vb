@@ -1004,6 +1004,7 @@ Wyjscie:
 
                 fileReader = My.Computer.FileSystem.OpenTextFileReader(s_File_Path, System.Text.Encoding.Default)
                 Dim stringReader As String = fileReader.ReadToEnd
+                fileReader.Close()
 
                 ' A file without Chr(1) is not parsed at all but still counts as read: the button
                 ' is enabled and True is returned.
@@ -1055,8 +1056,12 @@ Wyjscie:
 
                             Do Until InStr(dane_pozycje_entry, ":61:") = 0    'wyszukuje pozycje w DOKUMENCIE GDZIE OPISYWANE SA pojedyńcze dokumenty
 
+                                ' An item ends at its ":86:"; one without it ends at the next
+                                ' ":61:" or with the items.
+                                Dim nastepna As Integer = InStr(5, dane_pozycje_entry, ":61:")
                                 p = InStr(dane_pozycje_entry, ":86:")
-                                If p = 0 Then p = dane_pozycje_entry.Length
+                                If nastepna > 0 And (p = 0 Or nastepna < p) Then p = nastepna
+                                If p = 0 Then p = dane_pozycje_entry.Length + 1
 
                                 Dim Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita As String = Mid(dane_pozycje_entry, 1, p - 1).Trim.Replace(vbCrLf, " ").Replace(vbLf, " ").Replace(vbCr, " ")
 
@@ -1070,7 +1075,7 @@ Wyjscie:
                                 Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita = Mid(Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita, 5)
 
                                 '### KIERUNEK ###
-                                Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Kierunek = Mid(Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita, 1, 1)
+                                Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Kierunek = IIf(Mid(Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita, 1, 1) = "D", JK_Bibliotekax_4.JK_Struktury.JK_MT940_Wyciagi_Class.JK_MT940_Pozycja_Element.Kierunek_Kwoty.Debet, JK_Bibliotekax_4.JK_Struktury.JK_MT940_Wyciagi_Class.JK_MT940_Pozycja_Element.Kierunek_Kwoty.Kredyt)
                                 Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita = Mid(Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita, 2)
                                 Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Litera_Kodu_Waluty = Mid(Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita, 1, 1)
                                 Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita = Mid(Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Rozbita, 2)
@@ -1094,8 +1099,7 @@ Wyjscie:
                                 End If
 
                                 '######################################################
-                                p = InStr(dane_pozycje_entry, ":86:")
-                                If p > 0 Then
+                                If Mid(dane_pozycje_entry, p, 4) = ":86:" Then
                                     '### DANE MT940 mBANK.
                                     dane_pozycje_entry = Mid(dane_pozycje_entry, p + 4)
 
@@ -1105,10 +1109,12 @@ Wyjscie:
                                         Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Opis_Tranzakcji = Mid(dane_pozycje_entry, 1, InStr(dane_pozycje_entry, ":61:") - 1).Trim.Replace(vbCrLf, " ").Replace(vbLf, " ").Replace(vbCr, " ")
                                         dane_pozycje_entry = Mid(dane_pozycje_entry, InStr(dane_pozycje_entry, ":61:"))
                                     Else
-                                        Dim Opis_Tranzakcji As String = Mid(dane_pozycje_entry, 1, p - 1).Trim.Replace(vbCrLf, " ").Replace(vbLf, " ").Replace(vbCr, " ")
+                                        Dim Opis_Tranzakcji As String = dane_pozycje_entry.Trim.Replace(vbCrLf, " ").Replace(vbLf, " ").Replace(vbCr, " ")
                                         Pozycje_Wyciagu_and_Tranzakcje_Wyciagu.Opis_Tranzakcji = Opis_Tranzakcji
                                     End If
 
+                                Else
+                                    dane_pozycje_entry = Mid(dane_pozycje_entry, p)
                                 End If
 
                                 '###################################################################################################################
@@ -1148,10 +1154,6 @@ Wyjscie:
 
 
                 End If
-
-                ' The reader is closed only after parsing, so it stays open while the text is
-                ' processed.
-                fileReader.Close()
 
                 _Form.Button_Zapisz.Enabled = True
                 Wczytaj_PLIK_mBank_MT940 = True

@@ -46,6 +46,20 @@ Public Class Testy_Wczytywanie
     End Sub
 
     <Fact>
+    Public Sub MBank_ze_znacznikami_czyta_pozycje_z_opisem_i_bez_niego()
+        Dim Plik = IO.Path.Combine(Program_Fixture.Dane, "mbank", "mbank_znaczniki.txt")
+        P.Na_UI(Sub() P.Okno.CheckBox1.Checked = False)
+        P.Wykonaj(Sub() JK_Formaty_Bankowe.Wczytaj_PLIK_mBank_MT940(P.Okno), Program_Fixture.Plik(Plik))
+
+        ' The 20,00 and 15,00 fees have no ":86:"; the last item of the first statement keeps its whole description.
+        Assert.Equal({"00031", "00032"}, JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi.Wyciagi.Select(Function(w) w.Numer_Wyciągu))
+        Assert.Equal({500, 20, 30, 40, 15}, Pozycje.Select(Function(x) x.Kwota))
+        Assert.Equal({"Przychod", "Rozchod", "Rozchod", "Rozchod", "Rozchod"}, Pozycje.Select(Function(x) x.Kierunek.ToString))
+        Assert.Equal({"Zapłata FS/4/2026", Nothing, "Opłata za prowadzenie rachunku i karty w grudniu 2026", "Zwrot zaliczki", Nothing}, Pozycje.Select(Function(x) x.Opis_Tranzakcji))
+        Assert.Equal({"BANK7", "BANK8", "BANK9", "BANK10", "BANK11"}, Pozycje.Select(Function(x) x.Referencje_banku))
+    End Sub
+
+    <Fact>
     Public Sub ING_czyta_csv_z_rachunkiem_odbiorcy()
         P.Wczytaj("ING (MT940)", IO.Path.Combine(Program_Fixture.Dane, "ing", "ing_2026_12.csv"))
 
