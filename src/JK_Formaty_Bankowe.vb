@@ -970,9 +970,7 @@ Wyjscie:
                 .SelectedPath = File_Path
             End With
 
-            _Form.FolderBrowserDialog1.ShowDialog()
-
-            If _Form.FolderBrowserDialog1.SelectedPath.Trim <> "" Then
+            If _Form.FolderBrowserDialog1.ShowDialog = Windows.Forms.DialogResult.OK AndAlso _Form.FolderBrowserDialog1.SelectedPath.Trim <> "" Then
                 Rejestr_Zapisz("Ostatnio użyta ścieżka [mBank (MT940)]", _Form.FolderBrowserDialog1.SelectedPath.Trim, False)
                 File_List = IO.Directory.GetFiles(_Form.FolderBrowserDialog1.SelectedPath, "*.txt")
             End If
@@ -1207,9 +1205,7 @@ Wyjscie:
                 .SelectedPath = File_Path
             End With
 
-            _Form.FolderBrowserDialog1.ShowDialog()
-
-            If _Form.FolderBrowserDialog1.SelectedPath.Trim <> "" Then
+            If _Form.FolderBrowserDialog1.ShowDialog = Windows.Forms.DialogResult.OK AndAlso _Form.FolderBrowserDialog1.SelectedPath.Trim <> "" Then
                 Rejestr_Zapisz("Ostatnio użyta ścieżka [mBank (wyciąg z kart)]", _Form.FolderBrowserDialog1.SelectedPath.Trim, False)
                 File_List = IO.Directory.GetFiles(_Form.FolderBrowserDialog1.SelectedPath, "*.dat")
             End If
@@ -1231,8 +1227,8 @@ Wyjscie:
 
             Try
                 '## mBANK Wyciag z kart
-                Dim fileReader As System.IO.StreamReader
-                fileReader = My.Computer.FileSystem.OpenTextFileReader(s_File_Path, System.Text.Encoding.Default)
+                ' Using closes the file also when a line throws.
+                Using fileReader As System.IO.StreamReader = My.Computer.FileSystem.OpenTextFileReader(s_File_Path, System.Text.Encoding.Default)
                 Dim stringReader As String = fileReader.ReadLine
 
                 ' An empty file makes ReadLine return Nothing, so Trim throws and the file ends in
@@ -1300,7 +1296,7 @@ Wyjscie:
 
                 End If
 
-                fileReader.Close()
+                End Using
 
                 _Form.Button_Zapisz.Enabled = True
                 Wczytaj_PLIK_mBank_wyciag_z_karty = True
