@@ -26,6 +26,8 @@ ustaw Operator ADMIN
 ustaw Haslo_Operatora ""
 
 export LANG=pl_PL.UTF-8 LC_ALL=pl_PL.UTF-8 MONO_IOMAP=all
+# Mono's file dialog opens at the desktop folder and stops on a warning when it is missing.
+mkdir -p "$HOME/Desktop"
 export ERP_STANDIN_CONNECTION="${ERP_STANDIN_CONNECTION:-Data Source=127.0.0.1;User ID=sa;Password=demo}"
 program=src/bin/Debug/net48/JK_Import_Wyciagow.exe
 if [ -n "${DISPLAY:-}" ]; then exec mono "$program"; else exec xvfb-run -a -s "-screen 0 1600x1200x24" mono "$program"; fi

@@ -7,6 +7,8 @@ dotnet build JKImportWyciagow.slnx -nologo -v q
 bash stubs/services.sh start
 bash stubs/services.sh reset-demo
 export LANG=pl_PL.UTF-8 LC_ALL=pl_PL.UTF-8 MONO_IOMAP=all
+# Mono's file dialog opens at the desktop folder and stops on a warning when it is missing.
+mkdir -p "$HOME/Desktop"
 export ERP_STANDIN_CONNECTION="Data Source=127.0.0.1;User ID=sa;Password=demo"
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 set +e
