@@ -47,7 +47,7 @@ Partial Public Class Form1
 
             Dim raport As OP_KASBOLib.RaportKBClass
             Dim ID_raportu As Integer
-            Dim __Rachunki_zapisu_z_Optimy As Object
+            Dim Rachunek_z_Optimy As Object
             Dim ___Resync As Integer
 
             Dim temp_liczba As Integer
@@ -57,7 +57,7 @@ Partial Public Class Form1
             Next
 
             ' Sorting by statement date saves earlier statements before later ones.
-            Dim wyciagi_do_przeslanie = wyciagi_temp.OrderBy(Function(x) x.Data_Wyciagu).ToList
+            Dim wyciagi_do_przeslania = wyciagi_temp.OrderBy(Function(x) x.Data_Wyciagu).ToList
             Dim Pracownicy_TABELA = Tabela_Select("PRE_PraId, PRE_PreId", "CDN.PracEtaty", "", "", False, 0)
             Dim perPreId = New DataView(Pracownicy_TABELA)
             Dim pk1(0) As DataColumn
@@ -87,7 +87,7 @@ Partial Public Class Form1
             sql_zapytanie2 &= " FROM CDN.BnkZapisy INNER JOIN JK_Import_Wyciagow ON CDN.BnkZapisy.BZp_ImportRowId = JK_Import_Wyciagow.JK_Import_Wyciagow_Pozycja_Guid "
             sql_zapytanie2 &= " WHERE JK_Import_Wyciagow_DokIdKb = 0 "
 
-            For Each Wyciag In wyciagi_do_przeslanie
+            For Each Wyciag In wyciagi_do_przeslania
                 i = i + 1
                 ' Errors here are caught per statement, so one bad statement does not stop the
                 ' rest.
@@ -106,7 +106,7 @@ Partial Public Class Form1
                         ' Dashes and spaces are stripped only from the stored account number, so
                         ' the statement number must already lack them. Quotes are doubled to keep
                         ' the value inside the SQL literal.
-                        __Rachunki_zapisu_z_Optimy = Sesja1.CreateObject("CDN.Rachunki").Item("replace(replace(BRa_RachunekNr,'-',''),' ','') = '" & Wyciag.Numer_Rachunku.Trim.Replace("'", "''") & "'")
+                        Rachunek_z_Optimy = Sesja1.CreateObject("CDN.Rachunki").Item("replace(replace(BRa_RachunekNr,'-',''),' ','') = '" & Wyciag.Numer_Rachunku.Trim.Replace("'", "''") & "'")
                         czywykonano = True
                     Catch ex As Exception
                         oo()
@@ -119,15 +119,15 @@ Partial Public Class Form1
 
                         raport = Sesja1.CreateObject("CDN.RaportyKB").AddNew
 
-                        raport.Rachunek = __Rachunki_zapisu_z_Optimy
+                        raport.Rachunek = Rachunek_z_Optimy
                         ' These starting values sit outside real posting dates, so the first entry
                         ' replaces both. Example: entries dated 2020-03-05 and 2020-03-02 give
                         ' 2020-03-02 to 2020-03-05. With no entries, both starting values stay.
                         data_poczatkowa = CDate("2999-01-01")
                         data_koncowa = CDate("2001-01-01")
 
-                        For Each kwota In Wyciag.Pozycje
-                            For Each zapis In kwota.Elementy
+                        For Each pozycja In Wyciag.Pozycje
+                            For Each zapis In pozycja.Elementy
                                 If data_poczatkowa > zapis.Data_Ksiegowania Then
                                     data_poczatkowa = zapis.Data_Ksiegowania
                                 End If

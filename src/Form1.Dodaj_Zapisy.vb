@@ -26,14 +26,14 @@ Partial Public Class Form1
             Dim i As Integer = 0
             Try
 
-                Dim pom_pozycja_Ensumerold As List(Of JK_MT940_Pozycja) = New List(Of JK_MT940_Pozycja)
+                Dim pom_Pozycje_Wyciagu As List(Of JK_MT940_Pozycja) = New List(Of JK_MT940_Pozycja)
 
                 ' ile counts statement items, while i counts their elements, so the progress text
                 ' "(i z ile)" can pass ile.
                 Dim ile As Integer = pom_Wyciag.Pozycje.Length
-                pom_pozycja_Ensumerold.AddRange(pom_Wyciag.Pozycje)
+                pom_Pozycje_Wyciagu.AddRange(pom_Wyciag.Pozycje)
 
-                For Each Pozycja In pom_pozycja_Ensumerold
+                For Each Pozycja In pom_Pozycje_Wyciagu
                     Call JK_Redukuj_Pamiec()
 
                     Dim OPTSESSION As Object

@@ -131,8 +131,8 @@ Partial Public Class Form1
             End If
 
 
-            Dim _REkords() As DataRow = _DT.Select(_Szukaj)
-            If _REkords.Count > 0 Then
+            Dim _Rekordy() As DataRow = _DT.Select(_Szukaj)
+            If _Rekordy.Count > 0 Then
                 ' String.Join treats a Nothing element as an empty string, so the result is never
                 ' Nothing. An entry with no description simply skips the first field.
                 _Nazwa_Operacji = String.Join(vbNewLine, New String() {JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje(_Pozycje_idx).Opis_Tranzakcji})
@@ -142,32 +142,32 @@ Partial Public Class Form1
                 _Kod_Tranzakcji = JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje(_Pozycje_idx).Kod_Tranzakcji
                 _Kwota_Wyciag = JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje(_Pozycje_idx).Kwota
                 _Kierunek = CStr(JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje(_Pozycje_idx).Kierunek)
-                For _Rekord2Rozlicz_idx As Integer = 0 To _REkords.Count - 1
+                For _Rekord2Rozlicz_idx As Integer = 0 To _Rekordy.Count - 1
                     ' The flag is reset for every document, so one statement entry can settle
                     ' several documents. Each document is settled at most once per entry.
                     _Kontynujac = True
                     ' Documents with JK_Import_Wyciagow_Rozliczaj = 1 are skipped, so a pair
                     ' already marked is not settled a second time. The Nothing and DBNull checks
                     ' come first so that the comparison with 1 is only made on a real value.
-                    Dim _Slizowanie_Rozliczenie_WstawioneAutomat As Boolean = IIf(((Not IsNothing(_REkords(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj)) AndAlso (Not IsDBNull(_REkords(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj)) AndAlso (_REkords(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj = 1)), True, False)
-                    If Not _Slizowanie_Rozliczenie_WstawioneAutomat Then
+                    Dim _Rozliczenie_Zaplanowane As Boolean = IIf(((Not IsNothing(_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj)) AndAlso (Not IsDBNull(_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj)) AndAlso (_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj = 1)), True, False)
+                    If Not _Rozliczenie_Zaplanowane Then
                         ' These columns are assigned straight to String and Double, so the query
                         ' must never return DBNull in them, or the cast throws.
-                        _NumerPelny = _REkords(_Rekord2Rozlicz_idx)!NumerPelny
-                        _NumerObcy = _REkords(_Rekord2Rozlicz_idx)!NumerObcy
-                        _ElixirO1 = _REkords(_Rekord2Rozlicz_idx)!ElixirO1
-                        _ElixirO2 = _REkords(_Rekord2Rozlicz_idx)!ElixirO2
-                        _ElixirO3 = _REkords(_Rekord2Rozlicz_idx)!ElixirO3
-                        _ElixirO4 = _REkords(_Rekord2Rozlicz_idx)!ElixirO4
+                        _NumerPelny = _Rekordy(_Rekord2Rozlicz_idx)!NumerPelny
+                        _NumerObcy = _Rekordy(_Rekord2Rozlicz_idx)!NumerObcy
+                        _ElixirO1 = _Rekordy(_Rekord2Rozlicz_idx)!ElixirO1
+                        _ElixirO2 = _Rekordy(_Rekord2Rozlicz_idx)!ElixirO2
+                        _ElixirO3 = _Rekordy(_Rekord2Rozlicz_idx)!ElixirO3
+                        _ElixirO4 = _Rekordy(_Rekord2Rozlicz_idx)!ElixirO4
                         ' The four parts are joined with no separator, for example "AB" + "CD" +
                         ' "" + "" gives "ABCD". This catches a reference split across the fields.
                         ' It is only tested after none of the single parts matched.
                         _ElixirO_Pelny = _ElixirO1 + _ElixirO2 + _ElixirO3 + _ElixirO4
-                        _DataDokt = _REkords(_Rekord2Rozlicz_idx)!DataDok
-                        _n_KwotaOplaty = _REkords(_Rekord2Rozlicz_idx)!Kwota
-                        _Kierunek_Wyciag = _REkords(_Rekord2Rozlicz_idx)!Kierunek
-                        _Waluta_Wyciag = _REkords(_Rekord2Rozlicz_idx)!Waluta
-                        _Rozliczono = _REkords(_Rekord2Rozlicz_idx)!Rozliczono
+                        _DataDokt = _Rekordy(_Rekord2Rozlicz_idx)!DataDok
+                        _n_KwotaOplaty = _Rekordy(_Rekord2Rozlicz_idx)!Kwota
+                        _Kierunek_Wyciag = _Rekordy(_Rekord2Rozlicz_idx)!Kierunek
+                        _Waluta_Wyciag = _Rekordy(_Rekord2Rozlicz_idx)!Waluta
+                        _Rozliczono = _Rekordy(_Rekord2Rozlicz_idx)!Rozliczono
                         ' A blank needle must be ruled out, because InStr returns 1 for an empty
                         ' search string, so every document would match every entry. Fields are
                         ' tried in a fixed order: description, additional description, bank
@@ -178,121 +178,121 @@ Partial Public Class Form1
                         ' sides are upper-cased.
                         If _Kontynujac AndAlso (Not IsNothing(_Nazwa_Operacji)) AndAlso (_Nazwa_Operacji.Trim <> "") Then
                             If Not (_NumerPelny.Trim = "" OrElse InStr(_Nazwa_Operacji.ToUpper, _NumerPelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_NumerObcy.Trim = "" OrElse InStr(_Nazwa_Operacji.ToUpper, _NumerObcy.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO1.Trim = "" OrElse InStr(_Nazwa_Operacji.ToUpper, _ElixirO1.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO2.Trim = "" OrElse InStr(_Nazwa_Operacji.ToUpper, _ElixirO2.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO3.Trim = "" OrElse InStr(_Nazwa_Operacji.ToUpper, _ElixirO3.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO4.Trim = "" OrElse InStr(_Nazwa_Operacji.ToUpper, _ElixirO4.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO_Pelny.Trim = "" OrElse InStr(_Nazwa_Operacji.ToUpper, _ElixirO_Pelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             End If
                         End If
                         If _Kontynujac AndAlso (Not IsNothing(_Dodatkowy_opis)) AndAlso (_Dodatkowy_opis.Trim <> "") Then
                             If Not (_NumerPelny.Trim = "" OrElse InStr(_Dodatkowy_opis.ToUpper, _NumerPelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_NumerObcy.Trim = "" OrElse InStr(_Dodatkowy_opis.ToUpper, _NumerObcy.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO1.Trim = "" OrElse InStr(_Dodatkowy_opis.ToUpper, _ElixirO1.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO2.Trim = "" OrElse InStr(_Dodatkowy_opis.ToUpper, _ElixirO2.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO3.Trim = "" OrElse InStr(_Dodatkowy_opis.ToUpper, _ElixirO3.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO4.Trim = "" OrElse InStr(_Dodatkowy_opis.ToUpper, _ElixirO4.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO_Pelny.Trim = "" OrElse InStr(_Dodatkowy_opis.ToUpper, _ElixirO_Pelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             End If
                         End If
                         If _Kontynujac AndAlso (Not IsNothing(_Referencje_banku)) AndAlso (_Referencje_banku.Trim <> "") Then
                             If Not (_NumerPelny.Trim = "" OrElse InStr(_Referencje_banku.ToUpper, _NumerPelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_NumerObcy.Trim = "" OrElse InStr(_Referencje_banku.ToUpper, _NumerObcy.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO1.Trim = "" OrElse InStr(_Referencje_banku.ToUpper, _ElixirO1.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO2.Trim = "" OrElse InStr(_Referencje_banku.ToUpper, _ElixirO2.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO3.Trim = "" OrElse InStr(_Referencje_banku.ToUpper, _ElixirO3.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO4.Trim = "" OrElse InStr(_Referencje_banku.ToUpper, _ElixirO4.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO_Pelny.Trim = "" OrElse InStr(_Referencje_banku.ToUpper, _ElixirO_Pelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             End If
                         End If
                         If _Kontynujac AndAlso (Not IsNothing(_Referencje_klienta)) AndAlso (_Referencje_klienta.Trim <> "") Then
                             If Not (_NumerPelny.Trim = "" OrElse InStr(_Referencje_klienta.ToUpper, _NumerPelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_NumerObcy.Trim = "" OrElse InStr(_Referencje_klienta.ToUpper, _NumerObcy.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO1.Trim = "" OrElse InStr(_Referencje_klienta.ToUpper, _ElixirO1.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO2.Trim = "" OrElse InStr(_Referencje_klienta.ToUpper, _ElixirO2.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO3.Trim = "" OrElse InStr(_Referencje_klienta.ToUpper, _ElixirO3.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO4.Trim = "" OrElse InStr(_Referencje_klienta.ToUpper, _ElixirO4.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO_Pelny.Trim = "" OrElse InStr(_Referencje_klienta.ToUpper, _ElixirO_Pelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             End If
                         End If
                         If _Kontynujac AndAlso (Not IsNothing(_Kod_Tranzakcji)) AndAlso (_Kod_Tranzakcji.Trim <> "") Then
                             If Not (_NumerPelny.Trim = "" OrElse InStr(_Kod_Tranzakcji.ToUpper, _NumerPelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_NumerObcy.Trim = "" OrElse InStr(_Kod_Tranzakcji.ToUpper, _NumerObcy.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO1.Trim = "" OrElse InStr(_Kod_Tranzakcji.ToUpper, _ElixirO1.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO2.Trim = "" OrElse InStr(_Kod_Tranzakcji.ToUpper, _ElixirO2.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO3.Trim = "" OrElse InStr(_Kod_Tranzakcji.ToUpper, _ElixirO3.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO4.Trim = "" OrElse InStr(_Kod_Tranzakcji.ToUpper, _ElixirO4.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             ElseIf Not (_ElixirO_Pelny.Trim = "" OrElse InStr(_Kod_Tranzakcji.ToUpper, _ElixirO_Pelny.ToUpper) = 0) Then
-                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _REkords(_Rekord2Rozlicz_idx))
+                                Ustaw_Rozliczenie_Automat(_ConnectionString_Optima, _Pozycje_idx, _Rekordy(_Rekord2Rozlicz_idx))
                                 _Kontynujac = False
                             End If
                         End If

@@ -37,23 +37,23 @@ Partial Public Class Form1
         JKDGV_Lista_Wyciagow.Odswiez_DGV(True, Dokumenty_MT940_Wyciagi.Wyciagi, False)
         JKDGV_Lista_Wyciagow.Usun_Filtry_DGV()
 
-        Dim pom_Blad As Boolean = False
+        Dim pom_Wczytano As Boolean = False
         Select Case ComboBox_Rejestr.Text
 
             Case "Pekao SA (PROFFICE MT940)"
-                pom_Blad = Wczytaj_PLIK_PROFFICE_MT940(Me, "Plik Pekao SA MT940 txt|*.txt|Wszystkie pliki|*.*", "*.txt")
+                pom_Wczytano = Wczytaj_PLIK_PROFFICE_MT940(Me, "Plik Pekao SA MT940 txt|*.txt|Wszystkie pliki|*.*", "*.txt")
 
             Case "mBank (MT940)"
-                pom_Blad = Wczytaj_PLIK_mBank_MT940_v1_3(Me, "Plik mBank MT940 (detaliczny i korporacyjny) txt|*.txt|Wszystkie pliki|*.*", "*.txt")
+                pom_Wczytano = Wczytaj_PLIK_mBank_MT940_v1_3(Me, "Plik mBank MT940 (detaliczny i korporacyjny) txt|*.txt|Wszystkie pliki|*.*", "*.txt")
 
             Case "mBank (wyciąg z kart)"
-                pom_Blad = Wczytaj_PLIK_mBank_wyciag_z_karty(Me)
+                pom_Wczytano = Wczytaj_PLIK_mBank_wyciag_z_karty(Me)
 
             Case "ING (MT940)"
-                pom_Blad = Wczytaj_PLIK_ING_MT940(Me, "Plik ING MT940 csv|*.csv|Wszystkie pliki|*.*", "*.csv")
+                pom_Wczytano = Wczytaj_PLIK_ING_MT940(Me, "Plik ING MT940 csv|*.csv|Wszystkie pliki|*.*", "*.csv")
 
             Case "iPKO (MT940)"
-                pom_Blad = Wczytaj_PLIK_ING_MT940(Me, "Plik iPKO MT940 csv|*.csv|Wszystkie pliki|*.*", "*.csv")
+                pom_Wczytano = Wczytaj_PLIK_ING_MT940(Me, "Plik iPKO MT940 csv|*.csv|Wszystkie pliki|*.*", "*.csv")
 
             Case "ING (wyciąg z kart)"
                 oo()
@@ -64,7 +64,7 @@ Partial Public Class Form1
         End Select
 
         ' The grids are rebound only when the loader returned True.
-        If pom_Blad = True Then
+        If pom_Wczytano = True Then
             JKDGV_Lista_Wyciagow.Odswiez_DGV(True, Dokumenty_MT940_Wyciagi.Wyciagi, False)
             JKDGV_Pozycje.Odswiez_DGV(True, Dokumenty_MT940_Wyciagi_Pozycje, False)
         End If
@@ -152,8 +152,8 @@ Partial Public Class Form1
 
                     Form_Status_Dodaj_Opis("(" & pom_Licznik & " z " & pom_Ilosc_Poz & " ) Generuję rozliczenie (" & Zapis.NumerPelny & " z " & Zdarzenie.NumerPelny & ")", False, "", False, False)
                     TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.Resources.STOPY_16x16, "(" & pom_Licznik & " z " & pom_Ilosc_Poz & " ) Generuję rozliczenie (" & Zapis.NumerPelny & " z " & Zdarzenie.NumerPelny & ")", False, False)
-                    Dim pom_RozlicznieKB As OP_KASBOLib.RozliczenieKBClass = JK_OPT_Sesja.CreateObject("CDN.RozliczeniaKB").AddNew
-                    pom_RozlicznieKB.UstawDokumentyKB(Zapis, Zdarzenie, 1)
+                    Dim pom_RozliczenieKB As OP_KASBOLib.RozliczenieKBClass = JK_OPT_Sesja.CreateObject("CDN.RozliczeniaKB").AddNew
+                    pom_RozliczenieKB.UstawDokumentyKB(Zapis, Zdarzenie, 1)
 
                     JK_OPT_Sesja.Save()
 
