@@ -48,7 +48,6 @@ Partial Public Class Form1
             Dim raport As OP_KASBOLib.RaportKBClass
             Dim ID_raportu As Integer
             Dim Rachunek_z_Optimy As Object
-            Dim ___Resync As Integer
 
             Dim temp_liczba As Integer
             Dim wyciagi_temp As New List(Of JK_MT940_Wyciagi_Class.JK_MT940_Wyciag)
@@ -166,7 +165,7 @@ Partial Public Class Form1
                             ' Fills the bank entry ID into import rows by matching the import row
                             ' GUID. Only rows still at 0 are touched, so running this after every
                             ' saved statement links just the entries saved since the last run.
-                            ___Resync = Tabela_WykonajPolecenie(sql_zapytanie2, False, 0)
+                            Tabela_WykonajPolecenie(sql_zapytanie2, False, 0)
 
                             Form_Status_Dodaj_Opis("#ZZapisano wyciąg do bazy.", False, "", False, False)
                             TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.Resources.Zapisz_do_Optimy_16x16, "Zapisano wyciąg do bazy.", False, False)

@@ -173,7 +173,7 @@ Partial Public Class Form1
 
                             Zapis_KB.Kierunek = pom_Trans_Pozycje.Kierunek
                             Zapis_KB.KwotaKierunkowa = pom_Trans_Pozycje.Kwota
-                            ' This replaces the account number set at 103 with the possibly
+                            ' This replaces the account number set above with the possibly
                             ' PL-stripped number.
                             Zapis_KB.RachunekNr = pomrachunek
 

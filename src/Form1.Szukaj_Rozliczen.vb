@@ -104,7 +104,7 @@ Partial Public Class Form1
                     _Licznik_Odslon = 0
                 End If
             Else
-                TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.Resources.STOPY_16x16, "Szukam rozliczeń (" + CStr((_Pozycje_idx + 1)) + " z " + CStr(_Ile_Pozycji) + " x " + CStr(_Ile_Rekordow) + ") " + JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje(_Pozycje_idx).Podmiot.Nazwa + vbNewLine + JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje(_Pozycje_idx).Rachunek_Klienta)
+                TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.Resources.STOPY_16x16, "Szukam rozliczeń (" + CStr(_Pozycje_idx + 1) + " z " + CStr(_Ile_Pozycji) + " x " + CStr(_Ile_Rekordow) + ") " + JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje(_Pozycje_idx).Podmiot.Nazwa + vbNewLine + JK_Formaty_Bankowe.Dokumenty_MT940_Wyciagi_Pozycje(_Pozycje_idx).Rachunek_Klienta)
             End If
             ' Integer and floating division agree only when the index is a multiple of 50 (0, 50,
             ' 100 …). So messages are pumped and memory is reduced every 50 entries.
@@ -149,7 +149,7 @@ Partial Public Class Form1
                     ' Documents with JK_Import_Wyciagow_Rozliczaj = 1 are skipped, so a pair
                     ' already marked is not settled a second time. The Nothing and DBNull checks
                     ' come first so that the comparison with 1 is only made on a real value.
-                    Dim _Rozliczenie_Zaplanowane As Boolean = IIf(((Not IsNothing(_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj)) AndAlso (Not IsDBNull(_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj)) AndAlso (_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj = 1)), True, False)
+                    Dim _Rozliczenie_Zaplanowane As Boolean = (Not IsNothing(_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj)) AndAlso (Not IsDBNull(_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj)) AndAlso (_Rekordy(_Rekord2Rozlicz_idx)!JK_Import_Wyciagow_Rozliczaj = 1)
                     If Not _Rozliczenie_Zaplanowane Then
                         ' These columns are assigned straight to String and Double, so the query
                         ' must never return DBNull in them, or the cast throws.

@@ -26,7 +26,7 @@ Partial Public Class Form1
         ' upper-casing runs the step. Any other value skips it.
         If JK_Bibliotekax_4.JK_Rejestry.Rejestr_OdczytajPath_DopiszJakNieMa("Aktualizacje tabel", "Aktualizacja tabeli JK_Import_Wyciagow [" & baza & "] " & My.Application.Info.Version.ToString, "Nie").ToString.Trim.ToUpper = "NIE" Then
 
-            ' A result of -1 ends the whole method before the flag at 46 is written. The step is
+            ' A result of -1 ends the whole method before the flag below is written. The step is
             ' then retried on the next run, and the index, function and view steps are also
             ' skipped this time.
             jest = Tabela_Dodaj_Jak_Nie_Ma("dbo", baza, "JK_Import_Wyciagow", "JK_Import_Wyciagow_ID") = -1
@@ -59,7 +59,6 @@ Partial Public Class Form1
 
             Dim komenda As String = ""
 
-            komenda = ""
             ' The index is dropped if present and then created, so the step can run again for a
             ' new version without failing on an existing index.
             komenda = " IF  EXISTS (SELECT * FROM sys.indexes WHERE name='JK_PodmiotTyp_PodmiotID' AND object_id = OBJECT_ID('CDN.SchematPlatnosci')) "
@@ -83,7 +82,6 @@ Partial Public Class Form1
 
             Dim komenda As String = ""
 
-            komenda = ""
             komenda = " IF  EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo].[JK_Rachunki]') AND type in (N'FN'))"
             komenda += " drop function JK_Rachunki;"
             komenda += " else select 'ok'"
@@ -117,7 +115,6 @@ Partial Public Class Form1
 
             Dim komenda As String = ""
 
-            komenda = ""
             ' This view calls dbo.JK_Rachunki, so the function step above must run before this
             ' one.
             komenda = " if exists(select 1 from sys.views where name='JK_Rozliczenia_View' and type='v')"

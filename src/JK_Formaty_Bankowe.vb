@@ -477,7 +477,6 @@ Wyjscie:
         Dokumenty_MT940_Wyciagi_Pozycje = New List(Of JK_Bibliotekax_4.JK_Struktury.JK_MT940_Wyciagi_Class.JK_MT940_Pozycja_Element)
 
         Dim Nazwa_Pliku As String = ""
-        Dim czy_jest_imporot_dobrze_wypelniony As Boolean = False
 
         'mBANK
         For Each s_File_Path As String In File_List
@@ -700,8 +699,6 @@ Wyjscie:
                                                 Case "C22", "C2", "15"    'data dla wyciagu mBank
 
                                                 Case Else
-                                                    Dim tt = Pozycja_Wyciagu_Dokument_i_Pozycja_MT940_Opis_Dane_Elementy
-
                                                     oo()
 
                                             End Select
@@ -874,9 +871,6 @@ Wyjscie:
                                                     Pozycje_Wyciagu_and_Tranzakcje_Wyciagu_Podstawa.Referencje_klienta = Pozycje_Wyciagu_and_Tranzakcje_Wyciagu_Podstawa.Referencje_klienta & Mid(Raport_Rozbity, Len(Etykieta) + 1).Trim
 
                                                 Case Else
-                                                    Dim tt = Opis_86_Pole
-                                                    Dim tt_Etykieta = Etykieta
-
                                                     oo()
 
                                             End Select
